@@ -18,17 +18,17 @@ Namespace OBVOTIX.CommonTools
 
         Public Shared Event BeforeEmailSend(ByVal sender As Object, ByVal e As EmailEventArgs)
 
-        Public Shared Sub Report(ByVal ex As Exception, ByVal Attachment As String)
-            Send("Error report: " & ex.Message, String.Format("{0} {1} on {2} at {3}{4}{4}{5}", _
-                Application.ProductName, Application.ProductVersion, Environment.MachineName, Now, vbCrLf, ex.ToString), Attachment)
+        ''' <summary>Mails a report of the exception; Details, where given, follows it.</summary>
+        Public Shared Sub Report(ByVal ex As Exception, ByVal Details As String)
+            Send("Error report: " & ex.Message, String.Format("{0} {1} on {2} at {3}{4}{4}{5}{4}{6}", _
+                Application.ProductName, Application.ProductVersion, Environment.MachineName, Now, vbCrLf, ex.ToString, Details))
         End Sub
 
-        ''' <summary>Raises BeforeEmailSend, then sends; the attachment is a file path or Nothing.</summary>
-        Public Shared Sub Send(ByVal Subject As String, ByVal Body As String, ByVal Attachment As String)
+        ''' <summary>Raises BeforeEmailSend, then sends.</summary>
+        Public Shared Sub Send(ByVal Subject As String, ByVal Body As String)
             Using Client As New SmtpClient(), Email As New MailMessage()
                 Email.Subject = Subject
                 Email.Body = Body
-                If Not String.IsNullOrEmpty(Attachment) Then Email.Attachments.Add(New Attachment(Attachment))
                 RaiseEvent BeforeEmailSend(Nothing, New EmailEventArgs(Email))
                 ' Mono's SmtpClient reads the host from the settings but not the pickup folder.
                 Dim Settings As Net.Configuration.SmtpSection = CType(Configuration.ConfigurationManager.GetSection("system.net/mailSettings/smtp"), Net.Configuration.SmtpSection)

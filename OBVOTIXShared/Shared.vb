@@ -51,7 +51,12 @@ Namespace OBVOTIX.Shared.Net
         End Sub
 
         Public Shared Sub GotoWeb(ByVal URL As String)
-            Process.Start(New ProcessStartInfo(URL) With {.UseShellExecute = True})
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                ' Off Windows the desktop's opener is xdg-open; Mono's shell execute does not reach it.
+                Process.Start(New ProcessStartInfo("xdg-open", """" & URL & """") With {.UseShellExecute = False})
+            Else
+                Process.Start(New ProcessStartInfo(URL) With {.UseShellExecute = True})
+            End If
         End Sub
 
     End Class

@@ -1,5 +1,7 @@
 Imports System.ComponentModel
+Imports System.Runtime.CompilerServices
 Imports OBVOTIX.Connection
+Imports OBVOTIX.App
 
 Namespace OBVOTIX.SharedModules
 
@@ -33,7 +35,7 @@ Namespace OBVOTIX.SharedModules
         End Function
 
         Private Shared Function Value(ByVal frm As Form, ByVal Name As String, ByVal [Default] As Integer) As Integer
-            Return CInt(GetGALSetting(Application.ProductName, Section(frm), Name, CStr([Default])))
+            Return CInt(GetGALSetting(ProductOf(frm.GetType.Assembly), Section(frm), Name, CStr([Default])))
         End Function
 
         Public Shared Sub CheckScreenPos(ByVal frm As Form, ByVal RestoreSize As Boolean, ByVal RestoreWindowState As Boolean, _
@@ -53,11 +55,12 @@ Namespace OBVOTIX.SharedModules
 
         Public Shared Sub SaveScreenPos(ByVal frm As Form)
             Dim Bounds As Drawing.Rectangle = If(frm.WindowState = FormWindowState.Normal, frm.Bounds, frm.RestoreBounds)
-            SaveGALSetting(Application.ProductName, Section(frm), "Left", CStr(Bounds.Left))
-            SaveGALSetting(Application.ProductName, Section(frm), "Top", CStr(Bounds.Top))
-            SaveGALSetting(Application.ProductName, Section(frm), "Width", CStr(Bounds.Width))
-            SaveGALSetting(Application.ProductName, Section(frm), "Height", CStr(Bounds.Height))
-            SaveGALSetting(Application.ProductName, Section(frm), "WindowState", CStr(CInt(frm.WindowState)))
+            Dim Product As String = ProductOf(frm.GetType.Assembly)
+            SaveGALSetting(Product, Section(frm), "Left", CStr(Bounds.Left))
+            SaveGALSetting(Product, Section(frm), "Top", CStr(Bounds.Top))
+            SaveGALSetting(Product, Section(frm), "Width", CStr(Bounds.Width))
+            SaveGALSetting(Product, Section(frm), "Height", CStr(Bounds.Height))
+            SaveGALSetting(Product, Section(frm), "WindowState", CStr(CInt(frm.WindowState)))
         End Sub
 
     End Class
@@ -91,17 +94,27 @@ Namespace OBVOTIX.App
     ''' <summary>The running program's title and the version that the Update Manager installed.</summary>
     Public Module App
 
+        ''' <summary>The program: the entry assembly, or the one that asks where there is none.</summary>
+        Private Function Program(ByVal Caller As Reflection.Assembly) As Reflection.Assembly
+            Return If(Reflection.Assembly.GetEntryAssembly(), Caller)
+        End Function
+
+        Public Function ProductOf(ByVal Program As Reflection.Assembly) As String
+            Return Program.GetCustomAttributes(GetType(Reflection.AssemblyProductAttribute), False).Cast(Of Reflection.AssemblyProductAttribute).First.Product
+        End Function
+
         Public ReadOnly Property Title As String
+            <MethodImpl(MethodImplOptions.NoInlining)>
             Get
-                Dim Entry As Reflection.Assembly = If(Reflection.Assembly.GetEntryAssembly(), Reflection.Assembly.GetCallingAssembly())
-                Dim Attribute As Reflection.AssemblyTitleAttribute = Entry.GetCustomAttributes(GetType(Reflection.AssemblyTitleAttribute), False).Cast(Of Reflection.AssemblyTitleAttribute).FirstOrDefault
-                Return If(Attribute Is Nothing, Application.ProductName, Attribute.Title)
+                Return Program(Reflection.Assembly.GetCallingAssembly()).GetCustomAttributes(GetType(Reflection.AssemblyTitleAttribute), False).Cast(Of Reflection.AssemblyTitleAttribute).First.Title
             End Get
         End Property
 
+        ''' <summary>The "VersionString.NET" that the Update Manager saves for the program after an update.</summary>
         Public ReadOnly Property InstalledVersionString As String
+            <MethodImpl(MethodImplOptions.NoInlining)>
             Get
-                Return GetGALSetting(Application.ProductName, String.Empty, "VersionString.NET", "")
+                Return GetGALSetting(ProductOf(Program(Reflection.Assembly.GetCallingAssembly())), String.Empty, "VersionString.NET", "")
             End Get
         End Property
 

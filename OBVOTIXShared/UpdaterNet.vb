@@ -246,7 +246,7 @@ Namespace OBVOTIXUpdaterNet
         End Sub
 
         Public Sub Send()
-            ErrorHandler.Send("Update log: " & IO.Path.GetFileName(Filename), IO.File.ReadAllText(Filename), Filename)
+            ErrorHandler.Send("Update log: " & IO.Path.GetFileName(Filename), IO.File.ReadAllText(Filename))
         End Sub
     End Class
 

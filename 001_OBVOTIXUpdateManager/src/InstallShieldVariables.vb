@@ -65,7 +65,7 @@ Friend Module InstallShieldVariables
             Case "<PROGRAMFILES>"
                 Return My.Computer.FileSystem.SpecialDirectories.ProgramFiles
             Case "<TARGETDIR>"
-                Return FolderFunctions.GALProgramFilesPath() & "\" & GetInstallShieldStringFromFile(Filename, VariablesOption.AppName)
+                Return IO.Path.Combine(FolderFunctions.GALProgramFilesPath(), GetInstallShieldStringFromFile(Filename, VariablesOption.AppName))
             Case "<WINSYSDIR>"
                 Return FolderFunctions.GetSystemFolder
             Case "<GALCOMMONDIR>"
