@@ -287,8 +287,10 @@ Namespace OBVOTIXUpdaterNet
             Return Locking
         End Function
 
+        ''' <summary>The process's name and ID, and the programs it runs (under Mono the process is mono's).</summary>
         Public Shared Function GetProcessDescription(ByVal p As Process) As String
-            Return String.Format("{0} (process {1}){2}", p.ProcessName, p.Id, If(String.IsNullOrEmpty(p.MainWindowTitle), "", ":  " & p.MainWindowTitle))
+            Dim Programs As IEnumerable(Of String) = p.Modules.Cast(Of ProcessModule).Select(Function(m) m.ModuleName).Where(Function(m) m.EndsWith(".exe", StringComparison.OrdinalIgnoreCase))
+            Return String.Format("{0} (process {1}):  {2}", p.ProcessName, p.Id, String.Join(", ", Programs))
         End Function
 
     End Class

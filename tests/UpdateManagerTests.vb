@@ -180,7 +180,7 @@ Public Class UpdateManagerTests
                              Running.Kill()
                          End Sub
         Assert.Contains("Done!", RunUpdate())
-        Assert.Contains(Listed, Function(l) l.Contains("(process " & Running.Id & ")"))
+        Assert.Contains(Listed, Function(l) l.Contains("(process " & Running.Id & "):  Target.exe"))
         Assert.Equal("the new program", File.ReadAllText(Program))
 
         Site.Put(Product & "/Target.exe", "the program 2.0")
