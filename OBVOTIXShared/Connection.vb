@@ -54,7 +54,7 @@ Namespace OBVOTIX.Connection
 
         Private ReadOnly ShowErrors As Boolean
         Private m_UserID As String
-        Public ReadOnly Property Connection As NpgsqlConnection
+        Private Connection As NpgsqlConnection
 
         Public Sub New(ByVal ShowErrors As Boolean)
             Me.ShowErrors = ShowErrors
@@ -95,12 +95,12 @@ Namespace OBVOTIX.Connection
             Dim Builder As New NpgsqlConnectionStringBuilder With {
                 .Host = Profile("Server"), .Port = CInt(Profile("Port")), .Database = Profile("Database"),
                 .Username = UserID.Trim.ToLower, .Password = Password, .Pooling = Pooling}
-            _Connection = New NpgsqlConnection(Builder.ConnectionString)
+            Connection = New NpgsqlConnection(Builder.ConnectionString)
             Try
-                _Connection.Open()
+                Connection.Open()
             Catch ex As Exception When TypeOf ex Is NpgsqlException OrElse TypeOf ex Is Net.Sockets.SocketException
-                _Connection.Dispose()
-                _Connection = Nothing
+                Connection.Dispose()
+                Connection = Nothing
                 If ShowErrors Then MsgBox("Could not sign on:  " & ex.Message, MsgBoxStyle.Exclamation, "Sign On")
                 Return False
             End Try
@@ -110,13 +110,13 @@ Namespace OBVOTIX.Connection
         End Function
 
         Public Sub Close()
-            If _Connection IsNot Nothing Then _Connection.Dispose()
-            _Connection = Nothing
+            If Connection IsNot Nothing Then Connection.Dispose()
+            Connection = Nothing
             If Current Is Me Then Current = Nothing
         End Sub
 
         Public Function CreateCommand(ByVal SQL As String, ParamArray NamesAndValues() As Object) As NpgsqlCommand
-            Dim Command As New NpgsqlCommand(SQL, _Connection)
+            Dim Command As New NpgsqlCommand(SQL, Connection)
             For i As Integer = 0 To NamesAndValues.Length - 1 Step 2
                 Command.Parameters.AddWithValue(CStr(NamesAndValues(i)), NamesAndValues(i + 1))
             Next
