@@ -42,12 +42,9 @@ Namespace OBVOTIX.SharedModules
                                          ByVal RestoreLocation As Boolean, ByVal CenterOnScreen As Boolean)
             If RestoreSize Then frm.Size = New Drawing.Size(Value(frm, "Width", frm.Width), Value(frm, "Height", frm.Height))
             If RestoreLocation Then frm.Location = New Drawing.Point(Value(frm, "Left", frm.Left), Value(frm, "Top", frm.Top))
-            If CenterOnScreen Then
-                Dim Center As Drawing.Rectangle = Screen.GetWorkingArea(frm)
-                frm.Location = New Drawing.Point(Center.Left + (Center.Width - frm.Width) \ 2, Center.Top + (Center.Height - frm.Height) \ 2)
-            End If
-            ' Keep the window on a screen that is still there.
             Dim Area As Drawing.Rectangle = Screen.GetWorkingArea(frm)
+            If CenterOnScreen Then frm.Location = New Drawing.Point(Area.Left + (Area.Width - frm.Width) \ 2, Area.Top + (Area.Height - frm.Height) \ 2)
+            ' Keep the window on a screen that is still there.
             frm.Left = Math.Max(Area.Left, Math.Min(frm.Left, Area.Right - frm.Width))
             frm.Top = Math.Max(Area.Top, Math.Min(frm.Top, Area.Bottom - frm.Height))
             If RestoreWindowState Then frm.WindowState = CType(Value(frm, "WindowState", frm.WindowState), FormWindowState)

@@ -64,6 +64,13 @@ Public Module Gui
         End Using
     End Sub
 
+    Public Const MailFolder As String = "/tmp/obvotix-test-mail"
+
+    ''' <summary>The newest mail in the pickup folder of the tests' App.config.</summary>
+    Public Function LastMail() As String
+        Return File.ReadAllText(Directory.GetFiles(MailFolder).OrderBy(Function(f) File.GetLastWriteTime(f)).Last)
+    End Function
+
     Public Function NewFolder() As String
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "obvotix-test-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Folder)

@@ -256,7 +256,7 @@ Public Class TimeClockTests
     Public Sub UnhandledErrorsAreMailedToTheDeveloper()
         AttachMailHandler(GetType(Main))
         Main.HandleException(New InvalidOperationException("time clock test failure"))
-        Dim Mail As String = File.ReadAllText(Directory.GetFiles("/tmp/obvotix-test-mail").OrderBy(Function(f) File.GetLastWriteTime(f)).Last)
+        Dim Mail As String = LastMail()
         Assert.Contains("developer@support.example", Mail)
         Assert.Contains("time clock test failure", Mail)
     End Sub

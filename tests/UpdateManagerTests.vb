@@ -83,7 +83,7 @@ Public Class UpdateManagerTests
                              LogLines = CType(f, frmLogViewer).lstLog.Items.Cast(Of String).ToList
                              f.Close()
                          End Sub
-        Dim MailsBefore As Integer = If(Directory.Exists("/tmp/obvotix-test-mail"), Directory.GetFiles("/tmp/obvotix-test-mail").Length, 0)
+        Dim MailsBefore As Integer = If(Directory.Exists(MailFolder), Directory.GetFiles(MailFolder).Length, 0)
         Dim Status As List(Of String) = RunUpdate(Sub(frm)
                                                       Assert.Equal(100, frm.prgOverall.Value)
                                                       Assert.True(frm.btnViewLog.Enabled)
@@ -101,8 +101,8 @@ Public Class UpdateManagerTests
         Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(OldMenu), "PC JIMS", "Time Clock.desktop")))
         Dim LogFile As String = Status.First(Function(s) s.StartsWith("Logging to:  ")).Substring(13)
         Assert.Contains("Removing backup files", File.ReadAllText(LogFile))
-        Dim Mail As String = File.ReadAllText(Directory.GetFiles("/tmp/obvotix-test-mail").OrderBy(Function(f) File.GetLastWriteTime(f)).Last)
-        Assert.True(Directory.GetFiles("/tmp/obvotix-test-mail").Length > MailsBefore)
+        Dim Mail As String = LastMail()
+        Assert.True(Directory.GetFiles(MailFolder).Length > MailsBefore)
         Assert.Contains("errorreports@mailhost.example", Mail)
 
         ' The same site again: nothing differs in version or size.
@@ -201,7 +201,7 @@ Public Class UpdateManagerTests
     <Fact>
     Public Sub UnhandledErrorsAreMailedToErrorReports()
         Main.HandleException(New InvalidOperationException("update manager test failure"))
-        Dim Mail As String = File.ReadAllText(Directory.GetFiles("/tmp/obvotix-test-mail").OrderBy(Function(f) File.GetLastWriteTime(f)).Last)
+        Dim Mail As String = LastMail()
         Assert.Contains("errorreports@mailhost.example", Mail)
         Assert.Contains("update manager test failure", Mail)
     End Sub
