@@ -131,6 +131,11 @@ Namespace OBVOTIX.Connection
             If NewServer = String.Empty OrElse NewServer.Equals(OldServer, StringComparison.OrdinalIgnoreCase) Then Return False
             Profile("Server") = NewServer.Split(":"c)(0)
             If NewServer.Contains(":") Then Profile("Port") = NewServer.Split(":"c)(1)
+            Dim Port As Integer
+            If Not Integer.TryParse(Profile("Port"), Port) OrElse Port < 1 OrElse Port > 65535 Then
+                MsgBox("The port must be a number from 1 to 65535.", MsgBoxStyle.Exclamation, "Server Settings")
+                Return False
+            End If
             IO.Directory.CreateDirectory(Information.CAEProfilePath)
             IO.File.WriteAllLines(ProfileFile, Profile.Select(Function(p) p.Key & "=" & p.Value))
             Return True

@@ -120,6 +120,8 @@ Namespace OBVOTIX.SessionTools
             If Now.Subtract(LastAction.TimeOfLastAction).TotalMinutes >= InactivityMinutes Then
                 tmrInactivity.Enabled = False
                 RaiseEvent TimeOut(Me, EventArgs.Empty)
+                ' Still signed on (a modal dialog kept the form from closing): raised again at the next tick.
+                tmrInactivity.Enabled = m_Database IsNot Nothing
             End If
         End Sub
 

@@ -272,19 +272,30 @@ Namespace OBVOTIXUpdaterNet
 
     Public Class FileLocks
 
-        ''' <summary>The other processes that have one of the files mapped (matched by file name).</summary>
+        ''' <summary>The other processes that have one of the files mapped (matched by full path).</summary>
         Public Shared Function GetProcessesLockingFile(ByVal Filenames() As String) As List(Of Process)
-            Dim Names As New HashSet(Of String)(Filenames.Select(Function(f) IO.Path.GetFileName(f)), StringComparer.OrdinalIgnoreCase)
+            Dim Paths As New HashSet(Of String)(Filenames.Select(Function(f) IO.Path.GetFullPath(f)), StringComparer.OrdinalIgnoreCase)
             Dim Locking As New List(Of Process)
             Dim Own As Integer = Process.GetCurrentProcess.Id
             For Each p As Process In Process.GetProcesses()
                 Try
-                    If p.Id <> Own AndAlso p.Modules.Cast(Of ProcessModule).Any(Function(m) Names.Contains(m.ModuleName)) Then Locking.Add(p)
+                    If p.Id <> Own AndAlso MappedFiles(p).Any(Function(f) Paths.Contains(f)) Then Locking.Add(p)
                 Catch ex As Exception
                     ' A process that ended or can't be read holds nothing we can see.
                 End Try
             Next
             Return Locking
+        End Function
+
+        ''' <summary>
+        ''' The full paths of the files the process has mapped: from /proc/PID/maps where there is one
+        ''' (Mono gives every module the runtime's FileName), else from its modules.
+        ''' </summary>
+        Private Shared Function MappedFiles(ByVal p As Process) As IEnumerable(Of String)
+            Dim Maps As String = "/proc/" & p.Id & "/maps"
+            If Not IO.File.Exists(Maps) Then Return p.Modules.Cast(Of ProcessModule).Select(Function(m) m.FileName)
+            ' A line ends with the mapped file's path, from its first "/".
+            Return IO.File.ReadAllLines(Maps).Where(Function(l) l.Contains("/")).Select(Function(l) l.Substring(l.IndexOf("/"c)))
         End Function
 
         ''' <summary>The process's name and ID, and the programs it runs (under Mono the process is mono's).</summary>

@@ -168,6 +168,9 @@ Public Class TimeClockTests
     <Fact>
     Public Sub AnUnapprovedConnectionProfileSignsOff()
         WithForm(Sub(frm)
+                     ' Opened while signed off, the File menu disables Sign Off.
+                     frm.mnuAppFile.ShowDropDown()
+                     frm.mnuAppFile.HideDropDown()
                      SignOn(frm, "JSMITH", "clock1")
                      frm.mnuAppTechnicalOtherCAESettings.PerformClick()
                      Assert.Empty(Dialogs.Messages)
@@ -177,17 +180,40 @@ Public Class TimeClockTests
                      File.WriteAllLines(ProfileFile, {"Server=127.0.0.1"})
                      frm.mnuAppTechnicalOtherCAESettings.PerformClick()
                      Assert.True(Dialogs.Shown("The system will now log you off."))
-                     Assert.True(frm.log.Visible)
+                     Assert.True(frm.log.Visible AndAlso frm.log.Enabled)
+                     Assert.Null(Database.Current)
                  End Sub)
     End Sub
 
     <Fact>
-    Public Sub InactivitySignsOffAndCloses()
+    Public Sub InactivitySignsOffAndClosesOnceADialogIsClosed()
         SaveGALSetting("OBVOTIX", "Session", "InactivityMinutes", "0.02")
+        Dim OpenPastTheTime As Boolean
         WithForm(Sub(frm)
                      SignOn(frm, "JSMITH", "clock1")
+                     Dialogs.OnForm = Sub(f)
+                                          WaitFor(Function() False, 3)
+                                          OpenPastTheTime = Not frm.IsDisposed
+                                          f.Close()
+                                      End Sub
+                     frm.mnuAppTechnicalOtherGridSettings.PerformClick()
+                     Assert.True(OpenPastTheTime)
                      Assert.True(WaitFor(Function() frm.IsDisposed, 10))
                      Assert.Null(Database.Current)
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ServerSettingsRefuseAPortOutOfRange()
+        WithForm(Sub(frm)
+                     For Each Port As String In {"abc", "99999"}
+                         Dialogs.OnForm = Sub(f) Dialogs.Enter(f, "localhost:" & Port)
+                         frm.mnuAppTechnicalOtherServerSettings.PerformClick()
+                     Next
+                     Assert.Equal(2, Dialogs.Messages.Where(Function(m) m = "The port must be a number from 1 to 65535.").Count)
+                     Assert.False(File.Exists(ProfileFile))
+                     SignOn(frm, "JSMITH", "clock1")
+                     Assert.True(frm.fraTimeClock.Visible)
                  End Sub)
     End Sub
 

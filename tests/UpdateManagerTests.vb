@@ -79,8 +79,12 @@ Public Class UpdateManagerTests
         File.WriteAllText(Path.Combine(OldMenu, "Time Clock.desktop"), "menu")
         Latest(Usual)
         Dim LogLines As List(Of String) = Nothing
+        Dim ViewerEnded As Boolean
         Dialogs.OnForm = Sub(f)
                              LogLines = CType(f, frmLogViewer).lstLog.Items.Cast(Of String).ToList
+                             CType(f, frmLogViewer).btnExit.PerformClick()
+                             ' Exit must end ShowDialog; the Close is there so that a failure here does not hang.
+                             ViewerEnded = f.DialogResult <> DialogResult.None
                              f.Close()
                          End Sub
         Dim MailsBefore As Integer = If(Directory.Exists(MailFolder), Directory.GetFiles(MailFolder).Length, 0)
@@ -98,6 +102,7 @@ Public Class UpdateManagerTests
         Assert.Equal("1.0.1", GetGALSetting(Product, "", "VersionString.NET", ""))
         Assert.Equal("1", Microsoft.Win32.Registry.LocalMachine.OpenSubKey(GALRoot & Product).GetValue("ForcePropagate"))
         Assert.Contains(LogLines, Function(l) l.StartsWith("Updated:  Target.exe" & vbTab & "1.0.0.0 -> "))
+        Assert.True(ViewerEnded)
         Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(OldMenu), "PC JIMS", "Time Clock.desktop")))
         Dim LogFile As String = Status.First(Function(s) s.StartsWith("Logging to:  ")).Substring(13)
         Assert.Contains("Removing backup files", File.ReadAllText(LogFile))
@@ -169,23 +174,38 @@ Public Class UpdateManagerTests
     <Fact>
     Public Sub WaitsForTheProgramHoldingAFileOrCancels()
         Latest(Usual)
-        ' The program itself running (here it stops at its argument check) holds Target.exe.
-        Dim Start As New ProcessStartInfo("mono", """" & Program & """") With {.UseShellExecute = False}
-        Start.EnvironmentVariables("MONO_PATH") = AppDomain.CurrentDomain.BaseDirectory
-        Dim Running As Process = Process.Start(Start)
+        ' The program itself running (here it stops at its argument check) holds Target.exe; a copy
+        ' of it in another folder holds nothing of this one.
+        Dim Launch As Func(Of String, Process) = Function(Exe)
+                                                     Dim Start As New ProcessStartInfo("mono", """" & Exe & """") With {.UseShellExecute = False}
+                                                     Start.EnvironmentVariables("MONO_PATH") = AppDomain.CurrentDomain.BaseDirectory
+                                                     Return Process.Start(Start)
+                                                 End Function
+        Dim Running As Process = Launch(Program)
+        Dim Copy As String = Path.Combine(NewFolder(), "Target.exe")
+        File.Copy(Program, Copy)
+        Dim Elsewhere As Process = Launch(Copy)
         Threading.Thread.Sleep(2000)
         Dim Listed As New List(Of String)
+        Dim StillWaiting As Boolean
+        ' Cancel answered No goes on waiting, and the update goes on when the program ends.
         Dialogs.OnForm = Sub(f)
                              Listed.AddRange(CType(f, frmFileLocks).lstProcesses.Items.Cast(Of String))
+                             CType(f, frmFileLocks).btnCancel.PerformClick()
+                             StillWaiting = f.DialogResult = DialogResult.None
                              Running.Kill()
+                             Elsewhere.Kill()
                          End Sub
         Assert.Contains("Done!", RunUpdate())
+        Assert.True(Dialogs.Shown("Are you sure you want to cancel the update?"))
+        Assert.True(StillWaiting)
         Assert.Contains(Listed, Function(l) l.Contains("(process " & Running.Id & "):  Target.exe"))
+        Assert.DoesNotContain(Listed, Function(l) l.Contains("(process " & Elsewhere.Id & ")"))
         Assert.Equal("the new program", File.ReadAllText(Program))
 
         Site.Put(Product & "/Target.exe", "the program 2.0")
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "OBVOTIXUpdateManager.exe"), Program, True)
-        Running = Process.Start(Start)
+        Running = Launch(Program)
         Threading.Thread.Sleep(2000)
         Dialogs.Answer = Function(Text) If(Text.StartsWith("Are you sure"), DialogResult.Yes, DialogResult.No)
         Dialogs.OnForm = Sub(f) CType(f, frmFileLocks).btnCancel.PerformClick()

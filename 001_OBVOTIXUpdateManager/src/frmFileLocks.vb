@@ -122,6 +122,9 @@ Public Class frmFileLocks
     Public Sub New(ByVal UpdateFiles As String())
 
         InitializeComponent()
+        ' CancelButton gave btnCancel the result Cancel, which would close the form before
+        ' btnCancel_Click asks; the click sets it on Yes alone.
+        Me.btnCancel.DialogResult = Windows.Forms.DialogResult.None
         Me.UpdateFiles = UpdateFiles
 
     End Sub

@@ -3,8 +3,8 @@ Public Class frmLogViewer
     Private log As UpdateLog
 
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
-        ' Hide does not dispose the form, so it can be shown again.
-        Me.Hide()
+        ' Ends ShowDialog, which hides the form without disposing it, so it can be shown again.
+        Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click

@@ -161,7 +161,7 @@ Public Class frmCyneNia
         MyBase.Cursor = Cursors.Default
         If ValidationResult = Database.CAEValidationResult.Invalid Then
             MsgBox("The system will now log you off.  Please contact Harbor Systems for assistance with CAE configuration.", MsgBoxStyle.Exclamation, "Error")
-            mnuAppFileSignOff.PerformClick()
+            mnuAppFileSignOff_Click(mnuAppFileSignOff, EventArgs.Empty)
         End If
     End Sub
 
