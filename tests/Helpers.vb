@@ -183,12 +183,13 @@ Public Class SiteServer
             Catch ex As Exception
                 Return
             End Try
-            Dim Name As String = Uri.UnescapeDataString(Context.Request.Url.AbsolutePath).TrimStart("/"c)
+            Dim Name As String = Uri.UnescapeDataString(Context.Request.RawUrl).TrimStart("/"c)
             Dim Response As HttpListenerResponse = Context.Response
             Dim FilePath As String = Path.Combine(Root, Name)
             If Name.StartsWith("redirect/") Then
                 Response.StatusCode = 302
-                Response.AddHeader("Location", "http://" & Address & "/" & Name.Substring(9))
+                ' As servers send it, the path stays escaped.
+                Response.AddHeader("Location", "http://" & Address & Context.Request.RawUrl.Substring(9))
             ElseIf Name = "error" Then
                 Response.StatusCode = 500
             ElseIf File.Exists(FilePath) Then

@@ -77,7 +77,12 @@ Public Class UpdateManagerTests
         Dim OldMenu As String = Path.Combine(FolderFunctions.GetSpecialFolder(FolderFunctions.CSIDL_FOLDERS.CSIDL_PROGRAMS), "J I M A S")
         Directory.CreateDirectory(OldMenu)
         File.WriteAllText(Path.Combine(OldMenu, "Time Clock.desktop"), "menu")
-        Latest(Usual)
+        ' A variable this version does not know resolves to nothing, and the next one still resolves.
+        Site.Put(Product & "/OBVOTIXUpdateManager1_FGI.txt", "[Program Files]" & vbLf & "Target=" & InstallPath & vbLf & "SelfRegistering=No" & vbLf &
+                 "[CAE]" & vbLf & "Target=<SUPPORTDIR><CAEINSTALLDIR>" & vbLf & "SelfRegistering=No")
+        Site.Put("masterlist.txt", "Target.exe" & vbLf & "Data.txt" & vbLf & "New.txt" & vbLf & "Cae.txt")
+        Site.Put(Product & "/Cae.txt", "cae")
+        Latest(Usual.Concat({"CAE" & vbTab & "Cae.txt" & vbTab & vbTab & "3"}).ToArray)
         Dim LogLines As List(Of String) = Nothing
         Dim ViewerEnded As Boolean
         Dialogs.OnForm = Sub(f)
@@ -99,6 +104,8 @@ Public Class UpdateManagerTests
         Assert.DoesNotContain("  Updating:  Data.txt", Status)
         Assert.Equal("the new program", File.ReadAllText(Program))
         Assert.Equal("new", File.ReadAllText(Path.Combine(InstallPath, "New.txt")))
+        Assert.Equal("cae", File.ReadAllText(Path.Combine(Information.CAEProfilePath, "Cae.txt")))
+        File.Delete(Path.Combine(Information.CAEProfilePath, "Cae.txt"))
         Assert.Equal("1.0.1", GetGALSetting(Product, "", "VersionString.NET", ""))
         Assert.Equal("1", Microsoft.Win32.Registry.LocalMachine.OpenSubKey(GALRoot & Product).GetValue("ForcePropagate"))
         Assert.Contains(LogLines, Function(l) l.StartsWith("Updated:  Target.exe" & vbTab & "1.0.0.0 -> "))
@@ -158,12 +165,20 @@ Public Class UpdateManagerTests
         Dim Old As Byte() = File.ReadAllBytes(Program)
 
         ' A second group wants Target.exe too: the first copy takes the downloaded file, the second
-        ' finds none, and the first group's file is restored.
+        ' finds none, and the first group's file is restored; the self-registering Tool.exe, never
+        ' reached, is registered again.
         Site.Put(Product & "/OBVOTIXUpdateManager1_FGI.txt", "[Program Files]" & vbLf & "Target=" & InstallPath & vbLf & "SelfRegistering=No" & vbLf &
-                 "[Copy]" & vbLf & "Target=" & Path.Combine(InstallPath, "Copy") & vbLf & "SelfRegistering=No")
-        Latest(Usual(0), "Copy" & vbTab & "Target.exe" & vbTab & "1.0.1.0" & vbTab & "15")
+                 "[Copy]" & vbLf & "Target=" & Path.Combine(InstallPath, "Copy") & vbLf & "SelfRegistering=No" & vbLf &
+                 "[Tools]" & vbLf & "Target=" & InstallPath & vbLf & "SelfRegistering=Yes")
+        Dim Tool As String = Path.Combine(InstallPath, "Tool.exe")
+        File.WriteAllText(Tool, "#!/bin/sh" & vbLf & "echo $1 >> " & Tool & ".log" & vbLf)
+        Process.Start("chmod", "+x " & Tool).WaitForExit()
+        Site.Put("masterlist.txt", "Target.exe" & vbLf & "New.txt" & vbLf & "Tool.exe")
+        Site.Put(Product & "/Tool.exe", "tool 2")
+        Latest(Usual(0), "Copy" & vbTab & "Target.exe" & vbTab & "1.0.1.0" & vbTab & "15", "Tools" & vbTab & "Tool.exe" & vbTab & vbTab & "6")
         Assert.Null(RunUpdate())
         Assert.Equal(Old, File.ReadAllBytes(Program))
+        Assert.Equal({"/UnregServer", "/RegServer"}, File.ReadAllLines(Tool & ".log"))
 
         ' A line of a group that the FGI file does not have is reported; the lines before it go on.
         Latest(Usual(0), "Nowhere" & vbTab & "New.txt" & vbTab & vbTab & "3")

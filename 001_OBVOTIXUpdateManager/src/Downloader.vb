@@ -43,10 +43,10 @@ Public Class FileDownloader
 
     ''' <summary>
     ''' Escapes characters that are not valid in a URI, such as a space: "a b.txt" becomes
-    ''' "a%20b.txt".
+    ''' "a%20b.txt"; an escape already there, such as "%20", is kept.
     ''' </summary>
     Private Function CleanURL(ByVal URL As String) As String
-        Return Uri.EscapeUriString(URL)
+        Return New Uri(URL).AbsoluteUri
     End Function
 
 
@@ -77,6 +77,7 @@ Public Class FileDownloader
                     URL = GetRedirectURL(Response)
                     If URL Is Nothing Then Return False
                     ' The redirect target goes through CleanURL again on the recursive call.
+                    DL.Dispose()
                     Return FileExists(URL)
                 Case HttpStatusCode.NotFound
                     Return False
@@ -143,6 +144,7 @@ Public Class FileDownloader
                     'we need to redirect
                     URL = GetRedirectURL(Response)
                     If URL Is Nothing Then Return False
+                    DL.Dispose()
                     Return DownloadAsText(URL, OutputFilename)
                 Case HttpStatusCode.NotFound
                     Return False

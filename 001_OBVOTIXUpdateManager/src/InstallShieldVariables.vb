@@ -70,8 +70,7 @@ Friend Module InstallShieldVariables
                 Return FolderFunctions.GetSystemFolder
             Case "<GALCOMMONDIR>"
                 Return FolderFunctions.GALCommonFilesPath()
-            Case "<CAEINSTALLDIR>"
-            Case "<CAEPROFILEDIR>"
+            Case "<CAEINSTALLDIR>", "<CAEPROFILEDIR>"
                 Return OBVOTIX.Connection.AS400.Information.CAEProfilePath
             Case Else
                 Return String.Empty

@@ -36,7 +36,8 @@ Friend Module Main
     Private Sub Application_ThreadException( _
         ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
         HandleException(e.Exception)
-        ShutDown()
+        ' Application.Run returns, and Main's Finally shuts down.
+        Application.Exit()
     End Sub
 
     Private Sub ErrorHandler_BeforeEmailSend( _

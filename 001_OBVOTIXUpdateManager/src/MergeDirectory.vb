@@ -32,7 +32,7 @@ Friend Module MergeDirectory
                 IO.Directory.CreateDirectory(sourceNewDirectory)
             End If
 
-            MergeDirectories(sourceDirectory.FullName, sourceNewDirectory, False)
+            MergeDirectories(sourceDirectory.FullName, sourceNewDirectory, Overwrite)
 
         Next sourceDirectory
 

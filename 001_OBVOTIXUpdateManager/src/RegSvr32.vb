@@ -44,13 +44,14 @@ Public Module RegSvr32
     End Function
 
     Private Function RegServerEXE(ByVal Filename As String, ByVal MethodName As String) As Boolean
-        Dim AppProcess As New Process
-        AppProcess.StartInfo.FileName = Filename
-        AppProcess.StartInfo.Verb = "open"
-        AppProcess.StartInfo.Arguments = MethodName
-        AppProcess.Start()
-        AppProcess.WaitForExit()
-        Return AppProcess.ExitCode = 0
+        Using AppProcess As New Process
+            AppProcess.StartInfo.FileName = Filename
+            AppProcess.StartInfo.Verb = "open"
+            AppProcess.StartInfo.Arguments = MethodName
+            AppProcess.Start()
+            AppProcess.WaitForExit()
+            Return AppProcess.ExitCode = 0
+        End Using
     End Function
 
     ''' <summary>

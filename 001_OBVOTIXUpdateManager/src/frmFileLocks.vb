@@ -79,12 +79,11 @@ Public Class frmFileLocks
 #Region " Form "
 
     Private Sub TimerBackgroundWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles TimerBackgroundWorker.DoWork
-        ' Polls every 1.5 seconds until no locks remain or FormClosing cancels or clears the
-        ' worker.
-        Do While (Not TimerBackgroundWorker Is Nothing) AndAlso Not TimerBackgroundWorker.CancellationPending
+        ' Polls every 1.5 seconds until no locks remain or FormClosing cancels the worker.
+        Do While Not DirectCast(sender, System.ComponentModel.BackgroundWorker).CancellationPending
             Me.RefreshLocks()
             If Me.LockCount = 0 Then
-                Me.DialogResult = Windows.Forms.DialogResult.OK
+                Me.Invoke(New MethodInvoker(Sub() Me.DialogResult = Windows.Forms.DialogResult.OK))
                 Exit Do
             End If
             Thread.Sleep(1500)

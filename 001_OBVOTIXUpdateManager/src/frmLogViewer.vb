@@ -37,6 +37,7 @@ Public Class frmLogViewer
             End If
             Me.lstLog.SelectedIndex = Me.lstLog.Items.Count - 1
         Next
+        g.Dispose()
         Me.lstLog.SelectedIndex = 0
         ' The widest measured line sets the extent, so the horizontal scrollbar reaches the end of
         ' the longest line.

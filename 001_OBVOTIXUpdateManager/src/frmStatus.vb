@@ -374,8 +374,9 @@ Public Class frmStatus
         Do Until iStartVariable < 0
             Dim iEndVariable As Integer = TargetPath.IndexOf(">", iStartVariable)
             Dim slVariable As String = TargetPath.Substring(iStartVariable, iEndVariable - iStartVariable + 1)
-            TargetPath = TargetPath.Replace(slVariable, GetInstallShieldDirectoryVariable(slVariable, Path.Combine(TempPath, FGIFile)))
-            iStartVariable = TargetPath.IndexOf("<", iEndVariable)
+            Dim slValue As String = GetInstallShieldDirectoryVariable(slVariable, Path.Combine(TempPath, FGIFile))
+            TargetPath = TargetPath.Replace(slVariable, slValue)
+            iStartVariable = TargetPath.IndexOf("<", iStartVariable + slValue.Length)
         Loop
 
         Return TargetPath
@@ -485,7 +486,7 @@ Public Class frmStatus
             For Each fg As FileGroup In UpdateFiles.Items
                 Dim isSelfRegistering As Boolean = fg.Properties("SelfRegistering").ToUpper = "YES"
                 For Each f As String In fg.Files.Values
-                    If BackupFiles.ContainsValue(f) Then
+                    If BackupFiles.ContainsValue(f) OrElse (File.Exists(f) AndAlso Not UpdatedFiles.Contains(Path.GetFileName(f))) Then
                         If isSelfRegistering Then
                             If Not RegSvr32.RegServer(f) Then
                                 RegisterFailedFiles(fg.Name).Files(f) = f
@@ -526,9 +527,11 @@ Public Class frmStatus
                 EventLog.Add("Had file locks... waiting for close.")
                 If frm.ShowDialog(Me) = DialogResult.Cancel Then
                     EventLog.Add("User cancelled file lock wait... Aborting.")
+                    frm.Dispose()
                     Return True
                 Else
                     EventLog.Add("All file locks were released.")
+                    frm.Dispose()
                 End If
             Else
                 frm.Dispose()
@@ -665,6 +668,10 @@ Public Class frmStatus
                 Next
             Next
         End If
+        ' They stay in the log: a second View Log adds them no more.
+        Errors.Clear()
+        UnregisterFailedFiles = Nothing
+        RegisterFailedFiles = Nothing
 
         Using frm As New frmLogViewer(log)
             frm.ShowDialog(Me)
