@@ -22,10 +22,15 @@ Public Class UpdateManagerTests
         Globals.LoadGlobalVariables()
         AttachMailHandler(GetType(Main))
         Site.Put("masterlist.txt", "Target.exe" & vbLf & "Data.txt" & vbLf & "New.txt")
-        Site.Put(Product & "/OBVOTIXUpdateManager1_FGI.txt", "' IS:AppName Target" & vbLf & "[Program Files]" & vbLf & "Target=" & InstallPath & vbLf & "SelfRegistering=No")
+        FGI()
         Site.Put(Product & "/Target.exe", "the new program")
         Site.Put(Product & "/New.txt", "new")
         Site.Put(Product & "/Data.txt", "atad")
+    End Sub
+
+    ''' <summary>The FGI file: the group Program Files, Target.exe's folder, then the given lines.</summary>
+    Private Sub FGI(ParamArray Lines() As String)
+        Site.Put(Product & "/OBVOTIXUpdateManager1_FGI.txt", String.Join(vbLf, {"' IS:AppName Target", "[Program Files]", "Target=" & InstallPath, "SelfRegistering=No"}.Concat(Lines)))
     End Sub
 
     Private Sub Latest(ParamArray Lines() As String)
@@ -78,8 +83,7 @@ Public Class UpdateManagerTests
         Directory.CreateDirectory(OldMenu)
         File.WriteAllText(Path.Combine(OldMenu, "Time Clock.desktop"), "menu")
         ' A variable this version does not know resolves to nothing, and the next one still resolves.
-        Site.Put(Product & "/OBVOTIXUpdateManager1_FGI.txt", "[Program Files]" & vbLf & "Target=" & InstallPath & vbLf & "SelfRegistering=No" & vbLf &
-                 "[CAE]" & vbLf & "Target=<SUPPORTDIR><CAEINSTALLDIR>" & vbLf & "SelfRegistering=No")
+        FGI("[CAE]", "Target=<SUPPORTDIR><CAEINSTALLDIR>", "SelfRegistering=No")
         Site.Put("masterlist.txt", "Target.exe" & vbLf & "Data.txt" & vbLf & "New.txt" & vbLf & "Cae.txt")
         Site.Put(Product & "/Cae.txt", "cae")
         Latest(Usual.Concat({"CAE" & vbTab & "Cae.txt" & vbTab & vbTab & "3"}).ToArray)
@@ -167,9 +171,7 @@ Public Class UpdateManagerTests
         ' A second group wants Target.exe too: the first copy takes the downloaded file, the second
         ' finds none, and the first group's file is restored; the self-registering Tool.exe, never
         ' reached, is registered again.
-        Site.Put(Product & "/OBVOTIXUpdateManager1_FGI.txt", "[Program Files]" & vbLf & "Target=" & InstallPath & vbLf & "SelfRegistering=No" & vbLf &
-                 "[Copy]" & vbLf & "Target=" & Path.Combine(InstallPath, "Copy") & vbLf & "SelfRegistering=No" & vbLf &
-                 "[Tools]" & vbLf & "Target=" & InstallPath & vbLf & "SelfRegistering=Yes")
+        FGI("[Copy]", "Target=" & Path.Combine(InstallPath, "Copy"), "SelfRegistering=No", "[Tools]", "Target=" & InstallPath, "SelfRegistering=Yes")
         Dim Tool As String = Path.Combine(InstallPath, "Tool.exe")
         File.WriteAllText(Tool, "#!/bin/sh" & vbLf & "echo $1 >> " & Tool & ".log" & vbLf)
         Process.Start("chmod", "+x " & Tool).WaitForExit()
