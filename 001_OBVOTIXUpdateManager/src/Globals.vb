@@ -46,7 +46,7 @@ Friend Module Globals
         ERR_SERVER_FILE_NOT_FOUND As String = "One or more requested updates cannot be found on the JIMS Update site.  Please contact Fabrikam Tech Support.", _
         ERR_FILE_RETRIEVAL As String = "There was an error retrieving one or more files.  Please try running JIMS Update again.", _
         ERR_OPEN_LATEST_FILE As String = "There was a problem accessing the downloaded list of updates.  Please run JIMS Update again.", _
-        ERR_PARSE_LASTEST_FILE As String = "There was a problem reading the list of updates - the file is probably corrupt.  Please run JIMS Update again.  Problem line:  ", _
+        ERR_PARSE_LATEST_FILE As String = "There was a problem reading the list of updates - the file is probably corrupt.  Please run JIMS Update again.  Problem line:  ", _
         ERR_VERSION_STRING As String = "There was in error in comparing file versions.  Please contact Fabrikam tech support.", _
         ERR_COLLECTION_ADD As String = "There was an error adding a file to a file group.", _
         ERR_LOCATING_UPDATE As String = "There was an error copying an updated file:  ", _

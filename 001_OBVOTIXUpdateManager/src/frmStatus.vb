@@ -113,16 +113,16 @@ Public Class frmStatus
     End Sub
     Private Sub CheckUpdateSiteAvailable()
         EventLog.Add("Checking availability of JIMS Update site.")
-        If DL.FileExists(MainUpdateURL & "no.html") Then
+        If DL.FileExists(MainUpdateURL & UpdateDownFile) Then
             If Not IsWhitelisted() Then
                 EventLog.Add("Updates down, and not Whitelisted; bailing out...")
-                Throw New GALException("Sorry, but the JIMS Update site is temporarily unavailable.  Please try again later.")
+                Throw New GALException(ERR_JIMS_UPDATE_DOWN)
             End If
         Else
             EventLog.Add("JIMS Update site appears up.")
             If IsBlacklisted() Then
                 EventLog.Add("Updates are available, but are currently disabled.  Code:  BL1")
-                Throw New GALException("Sorry, but the JIMS Update site is temporarily unavailable.  Please try again later.")
+                Throw New GALException(ERR_JIMS_UPDATE_DOWN)
             End If
         End If
     End Sub
@@ -152,10 +152,10 @@ Public Class frmStatus
         Return False
     End Function
     Private Function IsWhitelisted() As Boolean
-        Return IsCountyListedInFile("wlist.txt")
+        Return IsCountyListedInFile(WhitelistFile)
     End Function
     Private Function IsBlacklisted() As Boolean
-        Return IsCountyListedInFile("blist.txt")
+        Return IsCountyListedInFile(BlacklistFile)
     End Function
 
     Private Sub DownloadLatestFile()
@@ -164,8 +164,8 @@ Public Class frmStatus
             EventLog.Add("Success getting _Latest file.")
         Else
             EventLog.Add("Failed to get _Latest file.")
-            Errors.Add("Could not retrieve file: " & AppUpdateURL & LatestFile)
-            Throw New GALException("There are no updates available at this time." & vbCrLf & vbCrLf & "Could not retrieve file: " & AppUpdateURL & LatestFile)
+            Errors.Add(MSG_FILEGET & AppUpdateURL & LatestFile)
+            Throw New GALException("There are no updates available at this time." & vbCrLf & vbCrLf & MSG_FILEGET & AppUpdateURL & LatestFile)
         End If
     End Sub
     Private Sub CheckThatUpdatesAreEnabled()
@@ -197,12 +197,12 @@ Public Class frmStatus
     End Sub
     Private Sub DownloadUpdateControlList()
         EventLog.Add("Getting 'UpdaterControlList'.")
-        If DL.DownloadAsText(MainUpdateURL & "masterlist.txt", Path.Combine(TempPath, "masterlist.txt")) Then
+        If DL.DownloadAsText(MainUpdateURL & UpdateControlList, Path.Combine(TempPath, UpdateControlList)) Then
             EventLog.Add("Success getting 'UpdateControlList'.")
         Else
             EventLog.Add("Failed to get 'UpdateControlList'.")
-            Errors.Add("Error retrieving file:  masterlist.txt from:  " & AppUpdateURL)
-            Throw New GALException("Error retrieving file:  masterlist.txt from:  " & AppUpdateURL)
+            Errors.Add(ERR_FILEGET & UpdateControlList & " from:  " & AppUpdateURL)
+            Throw New GALException(ERR_FILEGET & UpdateControlList & " from:  " & AppUpdateURL)
         End If
     End Sub
     Private Sub DownloadFGIFile()
@@ -211,8 +211,8 @@ Public Class frmStatus
             EventLog.Add("Success getting _FGI file.")
         Else
             EventLog.Add("Failed to get _FGI file.")
-            Errors.Add("Error retrieving file:  " & FGIFile & " from:  " & AppUpdateURL)
-            Throw New GALException("Error retrieving file:  " & FGIFile & " from:  " & AppUpdateURL)
+            Errors.Add(ERR_FILEGET & FGIFile & " from:  " & AppUpdateURL)
+            Throw New GALException(ERR_FILEGET & FGIFile & " from:  " & AppUpdateURL)
         End If
     End Sub
     Private RemoteFiles As FileGroupCollection
@@ -244,7 +244,7 @@ Public Class frmStatus
         EventLog.Add("Parsing _Latest file.")
 
         If Not File.Exists(Path.Combine(TempPath, LatestFile)) Then
-            Errors.Add("There was a problem accessing the downloaded list of updates.  Please run JIMS Update again.")
+            Errors.Add(ERR_OPEN_LATEST_FILE)
             Exit Sub
         End If
 
@@ -268,13 +268,13 @@ Public Class frmStatus
                 Loop
             End Using
         Catch ex As Exception
-            Errors.Add("There was a problem reading the list of updates - the file is probably corrupt.  Please run JIMS Update again.  Problem line:  " & vbCrLf & CurrentLine)
+            Errors.Add(ERR_PARSE_LATEST_FILE & vbCrLf & CurrentLine)
         End Try
     End Sub
     Private Function FileIsUnderUpdateControl(ByVal Filename As String) As Boolean
-        If File.Exists(Path.Combine(TempPath, "masterlist.txt")) Then
+        If File.Exists(Path.Combine(TempPath, UpdateControlList)) Then
             Dim upFilename As String = Path.GetFileName(Filename).ToUpper
-            Using sr As New StreamReader(Path.Combine(TempPath, "masterlist.txt"))
+            Using sr As New StreamReader(Path.Combine(TempPath, UpdateControlList))
                 Do Until sr.EndOfStream
                     Dim mFile As String = sr.ReadLine
                     If mFile.ToUpper.Contains(upFilename) Then
@@ -357,9 +357,9 @@ Public Class frmStatus
                 NeedsUpdate = ServerFile.Version <> ClientFileVersion
             End If
         Catch ex As IOException
-            Errors.Add("SUPDTA ERR:  There was in error in comparing file versions.  Please contact Fabrikam tech support.   File1:  " & ServerFile.Name & vbCrLf & "   File2:  " & LocalFilename)
+            Errors.Add("SUPDTA ERR:  " & ERR_VERSION_STRING & "   File1:  " & ServerFile.Name & vbCrLf & "   File2:  " & LocalFilename)
         Catch ex As Exception
-            Errors.Add("There was in error in comparing file versions.  Please contact Fabrikam tech support." & vbCrLf & vbTab & "Remote File:  " & ServerFile.Name & vbCrLf & vbTab & "Client File:  " & LocalFilename)
+            Errors.Add(ERR_VERSION_STRING & vbCrLf & vbTab & "Remote File:  " & ServerFile.Name & vbCrLf & vbTab & "Client File:  " & LocalFilename)
         End Try
 
         Return NeedsUpdate
@@ -429,7 +429,7 @@ Public Class frmStatus
 
                 If Not File.Exists(RemoteFile) Then
                     EventLog.Add("Could not locate: " & RemoteFile)
-                    Errors.Add("There was an error copying an updated file:  " & RemoteFile)
+                    Errors.Add(ERR_LOCATING_UPDATE & RemoteFile)
                     RestoreBackupFiles(BackupFiles)
                     Return False
                 Else
@@ -457,7 +457,7 @@ Public Class frmStatus
                         EventLog.Add("Could not update: " & Path.GetFileName(f))
                         EventLog.Add("Error:  " & ex.GetType.ToString)
                         EventLog.Add("Message:  " & ex.Message)
-                        Errors.Add("An unknown error occurred." & vbTab & "Function:  CopyFiles" & vbTab & "  Error:  " & ex.GetType().ToString & " - " & ex.Message)
+                        Errors.Add(ERR_UNKNOWN & vbTab & "Function:  CopyFiles" & vbTab & "  Error:  " & ex.GetType().ToString & " - " & ex.Message)
                         RestoreBackupFiles(BackupFiles)
                         Return False
                     End Try
@@ -507,7 +507,7 @@ Public Class frmStatus
             EventLog.Add("Could not restore backup files")
             EventLog.Add("Error:  " & ex.GetType.ToString)
             EventLog.Add("Message:  " & ex.Message)
-            Errors.Add("An unknown error occurred." & vbTab & "Function:  RestoreBackupFiles" & vbTab & "  Error:  " & ex.GetType().ToString & " - " & ex.Message)
+            Errors.Add(ERR_UNKNOWN & vbTab & "Function:  RestoreBackupFiles" & vbTab & "  Error:  " & ex.GetType().ToString & " - " & ex.Message)
         End Try
     End Sub
     Private Function HasFileLocks() As Boolean
@@ -754,7 +754,7 @@ Public Class frmStatus
             SaveGALSetting(AppProductName, String.Empty, "VersionString.NET", NewVersion.ToString)
             File.Delete(Path.Combine(TempPath, LatestFile))
             File.Delete(Path.Combine(TempPath, FGIFile))
-            File.Delete(Path.Combine(TempPath, "masterlist.txt"))
+            File.Delete(Path.Combine(TempPath, UpdateControlList))
         Catch ex As GALException
             Throw
         Catch ex As Exception
