@@ -5,23 +5,23 @@ Module Main
     Private Sub AppDomain_CurrentDomain_UnhandledException( _
     ByVal sender As Object, _
     ByVal e As UnhandledExceptionEventArgs)
-        Dim ApplicationException As Exception ' In .NET 1.1 UnhandledExceptionEventArgs just has an object in a .ExceptionObject property
+        Dim ErrorObject As Exception ' In .NET 1.1 UnhandledExceptionEventArgs just has an object in a .ExceptionObject property
         If Not e.ExceptionObject Is Nothing Then
             If TypeOf (e.ExceptionObject) Is Exception Then
-                ApplicationException = DirectCast(e.ExceptionObject, Exception)
+                ErrorObject = DirectCast(e.ExceptionObject, Exception)
             Else
                 ' ExceptionObject need not be an Exception, so wrap its text in one for the
                 ' report.
-                ApplicationException = New Exception( _
+                ErrorObject = New Exception( _
                 "AppDomain.CurrentDomain.UnhandledException: " & _
                 e.ExceptionObject.ToString)
             End If
         Else
-            ApplicationException = New Exception( _
+            ErrorObject = New Exception( _
             "AppDomain.CurrentDomain.UnhandledException: " & _
             "An error occurred, but no ExceptionObject was given.")
         End If
-        HandleException(ApplicationException)
+        HandleException(ErrorObject)
         ShutDown()
     End Sub
 

@@ -23,12 +23,12 @@ Public Class frmClockOut
     Private Sub frmClockOut_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Every close, even the title bar button, is refused until the time is after clock-in.
         If Me.dtpClockOut.Value <= ClockInDateTime Then
-            MsgBox(String.Format("You cannot clock out before you clocked in."), MsgBoxStyle.Exclamation, "Invalid Time")
+            MsgBox("You cannot clock out before you clocked in.", MsgBoxStyle.Exclamation, "Invalid Time")
             e.Cancel = True
         End If
     End Sub
 
-    Private Sub Form1_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub frmClockOut_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Beep()
     End Sub
 
