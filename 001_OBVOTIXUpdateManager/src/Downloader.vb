@@ -198,8 +198,7 @@ Public Class FileDownloader
 
             DL.EnableEvents = True
 
-            Dim Downloadresults As Boolean = DL.Download(URL, OutputFilename)
-            If Not Downloadresults Then Return False
+            If Not DL.Download(URL, OutputFilename) Then Return False
 
             Return File.Exists(OutputFilename)
         Finally

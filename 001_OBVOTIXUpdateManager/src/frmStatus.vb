@@ -390,7 +390,7 @@ Public Class frmStatus
             If CheckFirst Then
                 EventLog.Add("Checking for updates first - confirmation will be required.")
                 SetStatus("Check complete.")
-                EventLog.Add("Updates available:  " & CStr(UpdatesToDo))
+                EventLog.Add("Updates available:  " & UpdatesToDo)
                 If Errors.Count = 0 Then
                     If UpdatesToDo Then
                         If MsgBox("There are updates available.  Would you like to retrieve them now?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then
@@ -618,8 +618,8 @@ Public Class frmStatus
                             EventLog.Add(String.Empty)
                             Throw New GALException("Error downloading """ & ShortFile & """")
                         Else
-                            AddDetail("  Retrying (attempt #" & CStr(RetryCount + 1) & ")...")
-                            EventLog.Add("Retrying (attempt #" & CStr(RetryCount + 1) & ")...")
+                            AddDetail("  Retrying (attempt #" & RetryCount + 1 & ")...")
+                            EventLog.Add("Retrying (attempt #" & RetryCount + 1 & ")...")
                         End If
                     Next
                 End If
@@ -713,7 +713,7 @@ Public Class frmStatus
             EventLog.Add("_Latest file parsed.")
             EventLog.Add("Building update info.")
             Dim UpdatesToDo As Boolean = Me.BuildUpdateInfo()
-            EventLog.Add("Update info built.  Work to do:  " & CStr(UpdatesToDo))
+            EventLog.Add("Update info built.  Work to do:  " & UpdatesToDo)
 
             If Not Me.AskToDownload(UpdatesToDo) Then
                 e.Cancel = True

@@ -30,7 +30,6 @@ Public Class frmCyneNia
 
     Private Sub UpdateClockStatus(Optional ByVal ShowClockOutMessage As Boolean = False)
 
-        Dim CurrentClockInfo As String = Nothing
         Dim IsClockedIn As Boolean
         Dim ClockedTime As DateTime
         Dim ClockAction As String
@@ -288,8 +287,7 @@ Public Class frmCyneNia
 
         ' The action follows the caption that UpdateClockStatus last set, not a fresh status
         ' query.
-        Dim CurrentClockAction As String = cmdClockIn.Text
-        Select Case CurrentClockAction
+        Select Case cmdClockIn.Text
             Case ClockInCaption
                 EmployeeManagement.TimeClock.ClockIn(AS400.UserID)
             Case ClockOutCaption
