@@ -55,7 +55,7 @@ Public Class frmFileLocks
         Me.AddProcessesToListBox(pProcesses)
     End Sub
 
-    Private Delegate Sub AddProcessesToListBoxDelegate(ByVal ProcNames As List(Of System.Diagnostics.Process))
+    Private Delegate Sub AddProcessesToListBoxDelegate(ByVal Procs As List(Of System.Diagnostics.Process))
     Private Delegate Sub RefreshLocksDelegate()
 
     Private Sub AddProcessesToListBox(ByVal Procs As List(Of Process))
